@@ -403,7 +403,7 @@ Public Class MainForm
         Dim correct = (playerSaysTrue = stories(currentIndex).IsTrue)
 
         If correct Then
-            score += 10
+            score += scorePerCorrect
             lblStory.Text &= ControlChars.CrLf & ControlChars.CrLf & "Correct!"
         Else
             lblStory.Text &= ControlChars.CrLf & ControlChars.CrLf &
@@ -455,9 +455,10 @@ Public Class MainForm
     Private Sub EndGame()
         ' Apply verdict ritual to the whole quiz
         Dim verdictText As String = GetVerdict()
-        ' The maximum is rounds * 10, matching the 10 points per correct answer; Normal gives 80.
+        ' The maximum is rounds * scorePerCorrect, the difficulty's points per correct answer;
+        ' Normal gives 80.
         ' The high score shown is the value from before this game.
-        Dim message = $"Game Over!{ControlChars.CrLf}Your score: {score} / {rounds * 10}{ControlChars.CrLf}{ControlChars.CrLf}Verdict: {verdictText}{ControlChars.CrLf}{ControlChars.CrLf}High score: {highScore}"
+        Dim message = $"Game Over!{ControlChars.CrLf}Your score: {score} / {rounds * scorePerCorrect}{ControlChars.CrLf}{ControlChars.CrLf}Verdict: {verdictText}{ControlChars.CrLf}{ControlChars.CrLf}High score: {highScore}"
 
         ' Only a strictly higher score replaces and saves the record, so a tie leaves it
         ' unchanged.
@@ -487,9 +488,9 @@ Public Class MainForm
     ' Inputs  : None (uses 'score' and 'rounds' variables)
     ' Outputs : Returns a string reacting to the player's level of skepticism
     Private Function GetVerdict() As String
-        ' The 10.0 forces floating-point division. For example, 6 correct out of 8 gives 60 / 80 =
-        ' 0.75, which falls in the middle verdict.
-        Dim normalizedScore As Double = score / (rounds * 10.0)
+        ' The / operator divides as floating point. For example, 6 correct out of 8 on Normal gives
+        ' 60 / 80 = 0.75, which falls in the middle verdict.
+        Dim normalizedScore As Double = score / (rounds * scorePerCorrect)
 
         ' The bands are 0.8 and above, 0.5 up to 0.8, and below 0.5.
         If normalizedScore >= 0.8 Then
