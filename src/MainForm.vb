@@ -15,6 +15,7 @@ Public Class MainForm
     Private lblHighScore As Label
     Private progMeter As ProgressBar
     Private tmrFlip As Timer
+    Private flipHandler As EventHandler
 
     ' === Story data ===
     Private Class StoryEntry
@@ -414,9 +415,9 @@ Public Class MainForm
         btnNext.Enabled = True
 
         Dim flickerCount = 0
-        ' The variable is declared before the lambda so the lambda can refer to itself in
-        ' RemoveHandler.
-        Dim flipHandler As EventHandler = Nothing
+        ' The handler is kept in a field so the lambda can refer to itself in RemoveHandler, and so
+        ' an answer given while the last flash still runs ends that flash first.
+        RemoveHandler tmrFlip.Tick, flipHandler
         flipHandler = Sub(s, ev)
                           flickerCount += 1
                           ' Odd ticks tint the form and even ticks restore it, giving two flashes

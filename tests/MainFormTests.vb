@@ -74,11 +74,12 @@ Public Class MainFormTests
         boxTimer.Start()
     End Sub
 
-    Private Function Flashes() As Boolean
-        Dim deadline = DateTime.Now.AddSeconds(2)
+    ' Runs the form's timers until the condition holds or the seconds have passed.
+    Private Function PumpUntil(condition As Func(Of Boolean), seconds As Double) As Boolean
+        Dim deadline = DateTime.Now.AddSeconds(seconds)
         While DateTime.Now < deadline
             Application.DoEvents()
-            If form.BackColor = Color.LightGoldenrodYellow Then Return True
+            If condition() Then Return True
             Threading.Thread.Sleep(20)
         End While
         Return False
@@ -120,12 +121,15 @@ Public Class MainFormTests
         Assert.False(Find(Of Button)("Truth").Enabled)
         Assert.False(Find(Of Button)("Lie").Enabled)
         Assert.True(Find(Of Button)("Next").Enabled)
-        Assert.True(Flashes())
+        Assert.True(PumpUntil(Function() form.BackColor = Color.LightGoldenrodYellow, 2))
 
         Click("Next")
         Answer(False)
         Assert.EndsWith("Not quite — that's " & If(Claim().IsTrue, "actually more true than it sounds.", "mostly a tall tale."), Story())
         Assert.Equal("Score: 12", Label("Score:"))
+        ' Answered while the first flash still ran, the form still ends in its own colour.
+        PumpUntil(Function() False, 4.5)
+        Assert.Equal(SystemColors.Control, form.BackColor)
     End Sub
 
     <Fact>
