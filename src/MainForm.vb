@@ -486,7 +486,7 @@ Public Class MainForm
     ' == GetVerdict Method ==
     ' Purpose : Generates a thematic response to the player's final score as a ritual
     '           judgment of how they treated the Baron’s statements.
-    ' Inputs  : None (uses 'score' and 'rounds' variables)
+    ' Inputs  : None (uses 'score', 'rounds' and 'scorePerCorrect' variables)
     ' Outputs : Returns a string reacting to the player's level of skepticism
     Private Function GetVerdict() As String
         ' The / operator divides as floating point. For example, 6 correct out of 8 on Normal gives
