@@ -511,7 +511,7 @@ Public Class MainForm
         lblDifficultyDisplay.Text = $"Difficulty: {difficulty}"
     End Sub
 
-    ' == StartGame Method (Event) ==
+    ' == BtnStartGame_Click Method (Event) ==
     ' Purpose : Reads the difficulty selection and configures gameplay settings.
     '           Disables the selection controls once the game begins.
     ' Inputs  : Standard event arguments (sender As Object, e As EventArgs)
