@@ -454,7 +454,6 @@ Public Class MainForm
     ' Inputs  : None
     ' Outputs : Opens dialog boxes with result info, updates high score, starts new game or closes
     Private Sub EndGame()
-        ' Apply verdict ritual to the whole quiz
         Dim verdictText As String = GetVerdict()
         ' The maximum is rounds * scorePerCorrect, the difficulty's points per correct answer;
         ' Normal gives 80.
