@@ -314,10 +314,10 @@ Public Class MainForm
         lblHighScore.Text = "High Score: 0"
 
         ' Create the file if it does not exist yet
-        If Not System.IO.File.Exists(highScoreFile) Then
+        If Not File.Exists(highScoreFile) Then
             ' This runs only when the earlier save left no file behind.
             Try
-                IO.File.WriteAllText(highScoreFile, "0")
+                File.WriteAllText(highScoreFile, "0")
             Catch ex As Exception
                 ' ignore save errors
             End Try
